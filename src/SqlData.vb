@@ -159,7 +159,7 @@ Public Class SQLData
         Dim Table As DataTable = dsClass.Tables("StoredProc")
         Dim ParamTable As DataTable = dsClass.Tables("Parameters")
 
-        Dim comSQLdb As Object = New System.Data.SqlClient.SqlCommand
+        Dim comSQLdb As New System.Data.SqlClient.SqlCommand
         With comSQLdb
             .CommandType = CommandType.StoredProcedure
             ' A name such as sp_wsDataSet_Ranges becomes dbo.[sp_wsDataSet_Ranges]. The brackets

@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="Details.asmx.vb" Class="ZenlaNia.Details" %>

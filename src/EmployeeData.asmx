@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="EmployeeData.asmx.vb" Class="ZenlaNia.EmployeeData" %>

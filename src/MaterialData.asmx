@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="MaterialData.asmx.vb" Class="ZenlaNia.MaterialData" %>

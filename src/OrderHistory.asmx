@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="OrderHistory.asmx.vb" Class="ZenlaNia.OrderHistory" %>

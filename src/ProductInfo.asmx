@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="ProductInfo.asmx.vb" Class="ZenlaNia.ProductInfo" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="SupplierData.asmx.vb" Class="ZenlaNia.SupplierData" %>
