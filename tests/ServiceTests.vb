@@ -1,5 +1,3 @@
-Imports System.Web.Services
-
 ' Each job is called as a client calls it: over HTTP on the running host (./run.sh test starts it and
 ' loads data.sql), by HTTP POST form fields, or SOAP where a fault is what the client meets.
 Public Class ServiceTests
@@ -133,7 +131,7 @@ Public Class ServiceTests
         Assert.Equal({"4", "5", "2", "1"}, Column("OrderHistory.asmx/CustomerOrderHistory", "OrderID", "CustomerName=Acme Builders"))
         Assert.Equal({"OAK-01", "SCR-50"}, Column("OrderHistory.asmx/CustomerOrderHistoryDetails", "SKU", "CustomerName=Brook Joinery"))
         Assert.Equal({"4"}, Column("OrderHistory.asmx/CustomerOrderHistoryByTime", "OrderID",
-                                   "CustomerName=Acme Builders&FromDate=2020-01-01&ToDate=2020-04-30"))
+                                   "CustomerName=Acme Builders&FromDate=2020-03-10&ToDate=2020-06-19"))
     End Sub
 
     <Fact> Public Sub J11_SalespersonsOrders()

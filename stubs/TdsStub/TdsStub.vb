@@ -45,7 +45,7 @@ Module TdsStub
                 End Select
                 WriteMessage(stream, reply.ToArray(), packetSize)
             Loop Until type = &H10 AndAlso db Is Nothing
-        Catch ex As IOException
+        Catch ex As Exception                                   ' the client left, or sent what this does not read
         Finally
             If db IsNot Nothing Then db.Dispose()
             client.Close()
