@@ -8,6 +8,9 @@
 Module TdsStub
 
     Private MariaDb As String = "Server=/run/mysqld/mysqld.sock;Protocol=Unix"
+    ' The collation sent at login and with every NVARCHAR column, and DATETIME's day 0.
+    Private ReadOnly Collation As Byte() = {9, 4, &HD0, 0, &H34}
+    Private ReadOnly Epoch As New DateTime(1900, 1, 1)
 
     Sub Main(args As String())
         Dim port = If(args.Length > 0, Integer.Parse(args(0)), 1433)
@@ -98,7 +101,7 @@ Module TdsStub
             Return Nothing
         End Try
         Token(w, &HE3, {1}, BVarChar(db.Database), BVarChar("master"))
-        Token(w, &HE3, {7, 5, 9, 4, &HD0, 0, &H34, 0})
+        Token(w, &HE3, {7, 5}, Collation, {0})
         Token(w, &HAD, {1, &H74, 0, 0, 4}, BVarChar("TdsStub"), {16, 0, 0, 0})
         Token(w, &HE3, {4}, BVarChar(packetSize.ToString()), BVarChar("4096"))
         Done(w, &HFD, 0, 0, 0)
@@ -161,7 +164,7 @@ Module TdsStub
             Case &H6D
                 Return If(length = 4, BitConverter.ToSingle(message, offset), BitConverter.ToDouble(message, offset))
             Case &H6F                                            ' days since 1900, then 1/300 seconds
-                Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(message, offset)) _
+                Return Epoch.AddDays(BitConverter.ToInt32(message, offset)) _
                     .AddMilliseconds(Math.Round(BitConverter.ToUInt32(message, offset + 4) / 0.3))
         End Select
         Throw New NotSupportedException("TDS parameter type " & type & " is not supported here")
@@ -186,7 +189,7 @@ Module TdsStub
             End Select
             w.Write(0)                                           ' user type
             w.Write(CUShort(1))                                  ' nullable
-            w.Write(If(kinds(i) = &HE7, New Byte() {&HE7, &H40, &H1F, 9, 4, &HD0, 0, &H34}, New Byte() {kinds(i), 8}))
+            w.Write(If(kinds(i) = &HE7, New Byte() {&HE7, &H40, &H1F}.Concat(Collation).ToArray(), New Byte() {kinds(i), 8}))
             w.Write(BVarChar(reader.GetName(i)))
         Next
         Dim rows = 0L
@@ -212,7 +215,7 @@ Module TdsStub
                         Case &H6D : w.Write(Convert.ToDouble(value))
                         Case Else
                             Dim time = CDate(value)
-                            w.Write((time.Date - New DateTime(1900, 1, 1)).Days)
+                            w.Write((time.Date - Epoch).Days)
                             w.Write(CUInt(Math.Round(time.TimeOfDay.TotalMilliseconds * 0.3)))
                     End Select
                 End If
