@@ -77,10 +77,7 @@ Public Class SQLData
 
 #End Region
 
-    ''' <summary>
-    ''' Declared As Object, so Tables and the other members used on it are bound late, at run time.
-    ''' </summary>
-    Dim dsClass As Object = New DataSet("SPSettings")
+    Dim dsClass As New DataSet("SPSettings")
 
     'Next we'll create the function to build the DataSet.  If you don't like this method, you can actually
     'build the DataSet right here in the Class.  I choose not because it gets in the way of code reading.
@@ -107,7 +104,7 @@ Public Class SQLData
 
         ' All four parameter columns are strings, so values, types and lengths are kept as text
         ' and parsed only when the command is built.
-        Dim Parameter As Object = New DataColumn("Parameter", System.Type.GetType("System.String"))
+        Dim Parameter As New DataColumn("Parameter", System.Type.GetType("System.String"))
         Table.Columns.Add(Parameter)
 
         Dim Value As New DataColumn("Value", System.Type.GetType("System.String"))
