@@ -238,10 +238,7 @@ Public Class SQLData
         ' returned as is.
         dsReturn = dsSQLData()
 
-        Dim dsOutput As DataSet
-
-        dsOutput = dsReturn
-        ExecuteDataSet = dsOutput
+        ExecuteDataSet = dsReturn
 
     End Function
 

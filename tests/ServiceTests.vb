@@ -39,7 +39,7 @@ Public Class ServiceTests
         End Using
     End Function
 
-    <Fact> Public Sub J18_EachServiceServesItsHelpPageAndWsdl()
+    <Fact> Public Sub EachServiceServesItsHelpPageAndWsdl()
         Using web As New WebClient()
             For Each service In Services
                 Dim wsdl = web.DownloadString(Host & service.Name & ".asmx?WSDL")
@@ -53,19 +53,19 @@ Public Class ServiceTests
         End Using
     End Sub
 
-    <Fact> Public Sub J1_CustomerLookups()
+    <Fact> Public Sub CustomerLookups()
         Assert.Equal("Brook Joinery", Value("Details.asmx/CustomerName", "CustID=2"))
         Assert.Equal("3", Value("Details.asmx/CustomerID", "sCustomerName=Cove Interiors"))
         Assert.Equal("South", Value("Details.asmx/CustomerRegion", "sCustomerName=Cove Interiors"))
     End Sub
 
-    <Fact> Public Sub J1_UnknownCustomerAnswersWithAFault()
+    <Fact> Public Sub UnknownCustomerAnswersWithAFault()
         Dim answer = SoapError(GetType(Details), "CustomerName", "<CustID>99</CustID>")
         Assert.Contains("<faultstring>", answer)
         Assert.DoesNotContain("CustomerNameResult", answer)
     End Sub
 
-    <Fact> Public Sub J2_CustomerLists()
+    <Fact> Public Sub CustomerLists()
         Assert.Equal({"Acme Builders", "Brook Joinery"}, Column("Details.asmx/CustomersByRegion", "CustomerName", "Region=North"))
         Assert.Equal({"Alan Ash", "Ann Archer"}, Column("Details.asmx/CustomerContacts", "ContactName", "sCustomerName=Acme Builders"))
         Assert.Equal({"Leeds", "York", "Truro"}, Column("Details.asmx/Customers", "City"))
@@ -73,7 +73,7 @@ Public Class ServiceTests
         Assert.Equal({"North", "South"}, Column("Details.asmx/Regions", "Region"))
     End Sub
 
-    <Fact> Public Sub J3_EmployeeLookups()
+    <Fact> Public Sub EmployeeLookups()
         Assert.Equal("E2", Value("EmployeeData.asmx/EmpID", "FirstName=Tia&LastName=Trader"))
         Assert.Equal("Sam Seller", Value("EmployeeData.asmx/FullName", "EmployeeID=E1"))
         Assert.Equal("Production Manager", Value("EmployeeData.asmx/JobTitle", "EmployeeID=E3"))
@@ -82,20 +82,20 @@ Public Class ServiceTests
         Assert.Equal({"Trader"}, Column("EmployeeData.asmx/EmpRecord", "LastName", "EmployeeID=E2"))
     End Sub
 
-    <Fact> Public Sub J4_EmployeeLists()
+    <Fact> Public Sub EmployeeLists()
         Assert.Equal({"Manager", "Seller", "Trader"}, Column("EmployeeData.asmx/EmployeeList", "LastName"))
         Assert.Equal({"E1", "E2", "E3"}, Column("EmployeeData.asmx/EmployeeIDs", "EmployeeID"))
         Assert.Equal({"E1", "E2"}, Column("EmployeeData.asmx/EmployeeSalesIDs", "EmployeeID"))
     End Sub
 
-    <Fact> Public Sub J5_MaterialByID()
+    <Fact> Public Sub MaterialByID()
         Assert.Equal("SCR-50", Value("MaterialData.asmx/SKU", "MaterialID=11"))
         Assert.Equal("Oak board 2m", Value("MaterialData.asmx/DescriptionByMaterialID", "MaterialID=10"))
         Assert.Equal("Screw 50mm", Value("MaterialData.asmx/MaterialName", "MaterialID=11"))
         Assert.Equal("Timber", Value("MaterialData.asmx/Category", "MaterialID=10"))
     End Sub
 
-    <Fact> Public Sub J6_MaterialBySku()
+    <Fact> Public Sub MaterialBySku()
         Assert.Equal("11", Value("MaterialData.asmx/MaterialIDBySKU", "SKU=SCR-50"))
         Assert.Equal("200", Value("MaterialData.asmx/CountPerUnit", "SKU=SCR-50"))
         Assert.Equal("Oak board 2m", Value("MaterialData.asmx/DescriptionBySKU", "SKU=OAK-01"))
@@ -103,19 +103,19 @@ Public Class ServiceTests
         Assert.Equal("Box", Value("MaterialData.asmx/UnitSize", "SKU=SCR-50"))
     End Sub
 
-    <Fact> Public Sub J7_MaterialPrices()
+    <Fact> Public Sub MaterialPrices()
         Assert.Equal("12.5", Value("MaterialData.asmx/LowestPriceAvailable", "SKU=OAK-01"))
         Assert.Equal("14", Value("MaterialData.asmx/PriceBySkuAndSupplier", "SKU=OAK-01&SupplierName=Fixings Ltd"))
         Assert.Equal({"Timber Co", "Fixings Ltd"}, Column("MaterialData.asmx/PriceBySuppliers", "SupplierName", "SKU=OAK-01"))
         Assert.Equal({"4.25"}, Column("MaterialData.asmx/CompleteDetails", "UnitPrice", "SKU=SCR-50"))
     End Sub
 
-    <Fact> Public Sub J8_MaterialLists()
+    <Fact> Public Sub MaterialLists()
         Assert.Equal({"10", "11"}, Column("MaterialData.asmx/MaterialIDs", "MaterialID"))
         Assert.Equal({"OAK-01", "SCR-50"}, Column("MaterialData.asmx/MaterialSKUs", "SKU"))
     End Sub
 
-    <Fact> Public Sub J9_OneOrder()
+    <Fact> Public Sub OneOrder()
         Assert.Equal("Ann Archer", Value("OrderHistory.asmx/CustomerContact", "OrderID=1"))
         Assert.Equal("Brook Joinery", Value("OrderHistory.asmx/CustomerName", "OrderID=3"))
         Assert.Equal(#3/10/2020#, Date.Parse(Value("OrderHistory.asmx/OrderDate", "OrderID=4"), Globalization.CultureInfo.InvariantCulture))
@@ -127,20 +127,20 @@ Public Class ServiceTests
         Assert.Equal({"Acme Builders"}, Column("OrderHistory.asmx/OrderDetails", "CustomerName", "OrderID=1"))
     End Sub
 
-    <Fact> Public Sub J10_CustomersOrders()
+    <Fact> Public Sub CustomersOrders()
         Assert.Equal({"4", "5", "2", "1"}, Column("OrderHistory.asmx/CustomerOrderHistory", "OrderID", "CustomerName=Acme Builders"))
         Assert.Equal({"OAK-01", "SCR-50"}, Column("OrderHistory.asmx/CustomerOrderHistoryDetails", "SKU", "CustomerName=Brook Joinery"))
         Assert.Equal({"4"}, Column("OrderHistory.asmx/CustomerOrderHistoryByTime", "OrderID",
                                    "CustomerName=Acme Builders&FromDate=2020-03-10&ToDate=2020-06-19"))
     End Sub
 
-    <Fact> Public Sub J11_SalespersonsOrders()
+    <Fact> Public Sub SalespersonsOrders()
         Assert.Equal({"6", "7", "2"}, Column("OrderHistory.asmx/SalespersonOrderHistory", "OrderID", "EmployeeID=E2"))
         Assert.Equal({"4", "5"}, Column("OrderHistory.asmx/SalespersonOrderHistoryByTime", "OrderID",
                                         "EmployeeID=E1&FromDate=2020-01-01&ToDate=2020-12-31"))
     End Sub
 
-    <Fact> Public Sub J12_OrderListings()
+    <Fact> Public Sub OrderListings()
         Assert.Equal(107, Column("OrderHistory.asmx/CompleteOrderHistory", "OrderID").Length)
         Assert.Equal({"1"}, Column("OrderHistory.asmx/OrdersToday", "OrderID"))
         Dim last100 = Column("OrderHistory.asmx/OrderHistoryLast100", "OrderID")
@@ -152,7 +152,7 @@ Public Class ServiceTests
         Assert.Equal({"6", "1"}, Column("OrderHistory.asmx/OpenOrders", "OrderID"))
     End Sub
 
-    <Fact> Public Sub J13_SalesSummaries()
+    <Fact> Public Sub SalesSummaries()
         Dim lastMonth = Date.Today.AddMonths(-1)
         Assert.Equal({lastMonth.Month.ToString(), Date.Today.Month.ToString()}, Column("OrderHistory.asmx/MonthySales", "SalesMonth"))
         Assert.Equal({"120", "29.25"}, Column("OrderHistory.asmx/MonthySales", "TotalSales"))
@@ -160,7 +160,7 @@ Public Class ServiceTests
         Assert.Equal(205.25, Column("OrderHistory.asmx/AnnualSales", "TotalSales").Sum(Function(t) Double.Parse(t)))
     End Sub
 
-    <Fact> Public Sub J14_ProductLookups()
+    <Fact> Public Sub ProductLookups()
         Assert.Equal("Oak table", Value("ProductInfo.asmx/Description", "ProductID=100"))
         Assert.Equal("Modern - Glass desk", Value("ProductInfo.asmx/DescriptionAndLine", "ProductID=102"))
         Assert.Equal("Chair", Value("ProductInfo.asmx/ProductType", "ProductID=101"))
@@ -168,7 +168,7 @@ Public Class ServiceTests
         Assert.Equal("101", Value("ProductInfo.asmx/ProdID", "Line=Classic&Description=Oak chair"))
     End Sub
 
-    <Fact> Public Sub J15_ProductCostsAndPrices()
+    <Fact> Public Sub ProductCostsAndPrices()
         Assert.Equal("40", Value("ProductInfo.asmx/ProductionCost", "ProductID=101"))
         Assert.Equal("8.5", Value("ProductInfo.asmx/ProductionHours", "ProductID=100"))
         Assert.Equal("150", Value("ProductInfo.asmx/RetailMarkup", "ProductID=100"))
@@ -178,7 +178,7 @@ Public Class ServiceTests
         Assert.Equal("1.5", Value("ProductInfo.asmx/WholesaleRatio", "ProductID=101"))
     End Sub
 
-    <Fact> Public Sub J16_ProductLists()
+    <Fact> Public Sub ProductLists()
         Assert.Equal({"100", "101"}, Column("ProductInfo.asmx/ProductsByLine", "ProductID", "Line=Classic"))
         Assert.Equal({"Table", "Chair", "Desk"}, Column("ProductInfo.asmx/ProductsComplete", "ProductType"))
         Assert.Equal({"100", "101", "102"}, Column("ProductInfo.asmx/ProductIDs", "ProductID"))
@@ -187,7 +187,7 @@ Public Class ServiceTests
         Assert.Equal({"OAK-01", "SCR-50", "OAK-01"}, Column("ProductInfo.asmx/ProductComponents", "SKU"))
     End Sub
 
-    <Fact> Public Sub J17_Suppliers()
+    <Fact> Public Sub Suppliers()
         Assert.Equal("Fixings Ltd", Value("SupplierData.asmx/SupplierNameByID", "SupplierID=2"))
         Assert.Equal("Wood", Value("SupplierData.asmx/SupplierTypeByName", "SupplierName=Timber Co"))
         Assert.Equal({"Derby", "Hull"}, Column("SupplierData.asmx/SupplierList", "City"))
@@ -195,11 +195,11 @@ Public Class ServiceTests
         Assert.Equal({"1", "2"}, Column("SupplierData.asmx/SupplierIDs", "SupplierID"))
     End Sub
 
-    <Fact> Public Sub J17_SupplierIDThatIsNotANumberAnswersWithAFault()
+    <Fact> Public Sub SupplierIDThatIsNotANumberAnswersWithAFault()
         Assert.Contains("<faultstring>", SoapError(GetType(SupplierData), "SupplierNameByID", "<SupplierID>abc</SupplierID>"))
     End Sub
 
-    <Fact> Public Sub J19_ProcedureRowsAsXmlDataDocument()
+    <Fact> Public Sub ProcedureRowsAsXmlDataDocument()
         Dim data As New SQLData()
         data.AddStoredProc("sp_wsDataSet_CustomerName_ByRegion")
         data.AddParameter("@Region", "North", "nVarChar", 50)
